@@ -23,8 +23,12 @@ Public Class ReportView1
 
     Private Sub Report1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
-        ' This runs before any date is picked, so day, month and year are still Nothing and are
-        ' bound as empty strings.
+        ' No date is picked yet, so the income shown is that of the picker's first date, today.
+        Dim englishDate As Globalization.CultureInfo = New System.Globalization.CultureInfo("en-US")
+        dateEng = Convert.ToDateTime(DateTimePicker1.Value, englishDate)
+        dayselect = dateEng.ToString("dd", englishDate)
+        monthselect = dateEng.ToString("MM", englishDate)
+        yearselect = dateEng.ToString("yyyy", englishDate)
         incometoday()
 
     End Sub
@@ -59,6 +63,7 @@ Public Class ReportView1
 
         ' the name of this table (can be anything)
         dt.Fill(dtSt, "modelist")
+        conn.Close()
 
         ' If there are rows in the table
         If dtSt.Tables("modelist").Rows.Count <> 0 Then
@@ -125,6 +130,7 @@ Public Class ReportView1
 
         ' the name of this table (can be anything)
         dt.Fill(dtSt, "modelist")
+        conn.Close()
 
         ' If there are rows in the table
         If dtSt.Tables("modelist").Rows.Count <> 0 Then
@@ -177,6 +183,7 @@ Public Class ReportView1
 
         ' the name of this table (can be anything)
         dt.Fill(dtSt, "modelist")
+        conn.Close()
 
         ' If there are rows in the table
         If dtSt.Tables("modelist").Rows.Count <> 0 Then
@@ -242,7 +249,11 @@ Public Class ReportView1
                 .Filter = "Excel file (*.xlsx)|*.xlsx|All files (*.*)|*.*"
                 .FilterIndex = 1
                 Dim fileName = .FileName
-                Dim objexcel As Excel.Application = New Excel.Application()
+                Dim objexcel As Excel.Application = Nothing
+                Try
+                    objexcel = New Excel.Application()
+                Catch ex As Runtime.InteropServices.COMException
+                End Try
                 Dim objbook As Excel.Workbook
                 Dim objsheet As Excel.Worksheet
                 If (objexcel Is Nothing) Then
@@ -273,9 +284,12 @@ Public Class ReportView1
                         numCell += 1
                     End While
                 Next
-                objbook.SaveAs(fileName)
-                objbook.Close()
-                objexcel.Quit()
+                Try
+                    objbook.SaveAs(fileName)
+                Finally
+                    objbook.Close(False)
+                    objexcel.Quit()
+                End Try
                 MessageBox.Show("Export to Excel Complete")
 
             End With
@@ -336,6 +350,7 @@ Public Class ReportView1
 
         ' the name of this table (can be anything)
         dt.Fill(dtSt, "modelist")
+        conn.Close()
 
 
         ' If there are rows in the table
@@ -378,6 +393,7 @@ Public Class ReportView1
 
         ' the name of this table (can be anything)
         dt.Fill(dtSt, "modelist")
+        conn.Close()
 
 
         ' If there are rows in the table
@@ -419,6 +435,7 @@ Public Class ReportView1
 
         ' the name of this table (can be anything)
         dt.Fill(dtSt, "modelist")
+        conn.Close()
 
 
         ' If there are rows in the table

@@ -36,7 +36,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             book.SaveAs(fileName)
         End Sub
 
-        Public Sub Close()
+        Public Sub Close(Optional saveChanges As Object = Nothing)
             book.Dispose()
         End Sub
     End Class

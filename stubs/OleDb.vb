@@ -45,17 +45,10 @@ Namespace Global.System.Data.OleDb
                                                            RegexOptions.IgnoreCase Or RegexOptions.Singleline), selectConnection.Connection)
         End Sub
 
-        ''' <summary>
-        ''' ReportView1 never closes its connections. OLE DB's pool has no upper bound but
-        ''' MySqlConnector's has, so the connection goes back to the pool once the rows are read.
-        ''' </summary>
+        ''' <summary>As OLE DB's, a connection that was open stays open.</summary>
         Public Function Fill(dataSet As DataSet, srcTable As String) As Integer
             Using adapter As New MySqlDataAdapter(SelectCommand)
-                Try
-                    Return adapter.Fill(dataSet, srcTable)
-                Finally
-                    SelectCommand.Connection.Close()
-                End Try
+                Return adapter.Fill(dataSet, srcTable)
             End Using
         End Function
     End Class

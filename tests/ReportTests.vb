@@ -21,15 +21,15 @@ Public Class ReportTests
         Next
     End Sub
 
-    Private Sub Run(sql As String, ParamArray values() As Object)
+    Private Function Run(sql As String, ParamArray values() As Object) As Object
         Using conn As New MySqlConnection(main.strconnection), command As New MySqlCommand(sql, conn)
             conn.Open()
             For Each value In values
                 command.Parameters.AddWithValue("", value)
             Next
-            command.ExecuteNonQuery()
+            Return command.ExecuteScalar()
         End Using
-    End Sub
+    End Function
 
     Private Sub Park(id As String, company As String, input As Date, output As Date?, pay As Integer?, Optional status As String = "END")
         Run("INSERT INTO OrchidHistory (IDGenCode, IDCompany, LicensePlate, InputDateTime, OutputDateTime, PayMoney, Status) VALUES (?, ?, ?, ?, ?, ?, ?)",
@@ -84,10 +84,11 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub OpeningTheReport_ShowsNoIncomeForNoDatePicked()
+    Public Sub OpeningTheReport_ShowsTodaysIncome()
         Park("G1", main.IDCompany, Date.Today, Date.Today, 100)
+        Park("G2", Other, Date.Today, Date.Today, 500)
         Dim report = OpenReport()
-        Assert.Equal("ไม่มีข้อมูล", report.Label2.Text.Trim())
+        Assert.Equal("100 บาท", report.Label2.Text)
     End Sub
 
     <Fact>
@@ -97,6 +98,13 @@ Public Class ReportTests
         Park("G3", main.IDCompany, #3/5/2026 12:00#, Nothing, Nothing, "START")
         Park("G4", Other, #3/5/2026 10:00#, #3/5/2026 12:00#, 500)
         Dim report = OpenReport()
+        ' A user who steps through a month of days first: no query keeps a session of its own.
+        Const Sessions As String = "SELECT COUNT(*) FROM information_schema.PROCESSLIST WHERE DB = DATABASE()"
+        Dim before = Run(Sessions)
+        For day = 1 To 31
+            report.DateTimePicker1.Value = #2/1/2026#.AddDays(day)
+        Next
+        Assert.Equal(before, Run(Sessions))
         report.DateTimePicker1.Value = #3/5/2026#
         Assert.Equal({"G3", "G2", "G1"}, Ids(report))
         Assert.Equal("ทะเบียนรถ", report.DataGridView1.Columns(1).HeaderText)
