@@ -25,7 +25,7 @@ Public Class ReportView1
 
         ' No date is picked yet, so the income shown is that of the picker's first date, today.
         Dim englishDate As Globalization.CultureInfo = New System.Globalization.CultureInfo("en-US")
-        dateEng = Convert.ToDateTime(DateTimePicker1.Value, englishDate)
+        dateEng = DateTimePicker1.Value
         dayselect = dateEng.ToString("dd", englishDate)
         monthselect = dateEng.ToString("MM", englishDate)
         yearselect = dateEng.ToString("yyyy", englishDate)
@@ -211,7 +211,7 @@ Public Class ReportView1
         Dim englishDate As Globalization.CultureInfo = New System.Globalization.CultureInfo("en-US")
         ' The date parts are taken under en-US so the year is Gregorian. Under th-TH, yyyy gives
         ' the Buddhist-era year, e.g. 2567 for 2024.
-        dateEng = Convert.ToDateTime(DateTimePicker1.Value, englishDate)
+        dateEng = DateTimePicker1.Value
         ' These are two-digit text with a leading zero, e.g. 5 March 2024 gives "05", "03" and
         ' "2024". These strings are what the queries compare against DAY, MONTH and YEAR.
         dayselect = dateEng.ToString("dd", englishDate)
@@ -219,14 +219,10 @@ Public Class ReportView1
         yearselect = dateEng.ToString("yyyy", englishDate)
 
         Dim thaDate As Globalization.CultureInfo = New System.Globalization.CultureInfo("th-TH")
-        Dim dateTha As Date
-        Dim thisThaYear As String
 
-        dateTha = Convert.ToDateTime(DateTimePicker1.Value, thaDate)
         ' The label shows the same date under th-TH, so its year is 543 above the Gregorian year
         ' used in the queries.
-        thisThaYear = dateTha.ToString("dd MMM yyyy", thaDate)
-        Label7.Text = thisThaYear
+        Label7.Text = DateTimePicker1.Value.ToString("dd MMM yyyy", thaDate)
         ShowAll1()
         incometoday()
         outcar()
@@ -243,7 +239,7 @@ Public Class ReportView1
         Dim save As SaveFileDialog = New SaveFileDialog()
         save.Filter = "Excel workbook|*.xlsx"
         If (save.ShowDialog() = Windows.Forms.DialogResult.OK) Then
-            With (save)
+            With save
                 .Title = "Save File Dialog"
                 .InitialDirectory = .FileName
                 .Filter = "Excel file (*.xlsx)|*.xlsx|All files (*.*)|*.*"
@@ -260,13 +256,10 @@ Public Class ReportView1
                     MessageBox.Show("Excel is not Install.")
                     Return
                 End If
-                Dim Missing As Object = Type.Missing
-                objbook = objexcel.Workbooks.Add(Missing)
+                objbook = objexcel.Workbooks.Add(Type.Missing)
                 objsheet = objbook.Sheets("sheet1")
 
-                Dim iLine As Integer = 0
-                Dim iColumn As Integer = 0
-                iColumn = DataGridView1.Columns.Count
+                Dim iColumn As Integer = DataGridView1.Columns.Count
                 For Each col In DataGridView1.Columns
                     ' Row 1 holds the grid's column names, which come from the query fields, not
                     ' the Thai header text set on the grid.
@@ -279,7 +272,7 @@ Public Class ReportView1
                     While numCell <> iColumn
                         ' Excel cells are 1-based and row 1 is the header, so grid cell (column 0,
                         ' row 0) lands in A2.
-                        objsheet.Cells(numLine + 2, numCell + 1).Value = DataGridView1(numCell, numLine).Value()
+                        objsheet.Cells(numLine + 2, numCell + 1).Value = DataGridView1(numCell, numLine).Value
                         'Increment the cell count.
                         numCell += 1
                     End While
@@ -307,18 +300,14 @@ Public Class ReportView1
     Private Sub DateTimePicker1_ValueChanged(sender As Object, e As EventArgs) Handles DateTimePicker1.ValueChanged
 
         Dim englishDate As Globalization.CultureInfo = New System.Globalization.CultureInfo("en-US")
-        dateEng = Convert.ToDateTime(DateTimePicker1.Value, englishDate)
+        dateEng = DateTimePicker1.Value
         dayselect = dateEng.ToString("dd", englishDate)
         monthselect = dateEng.ToString("MM", englishDate)
         yearselect = dateEng.ToString("yyyy", englishDate)
 
         Dim thaDate As Globalization.CultureInfo = New System.Globalization.CultureInfo("th-TH")
-        Dim dateTha As Date
-        Dim thisThaYear As String
 
-        dateTha = Convert.ToDateTime(DateTimePicker1.Value, thaDate)
-        thisThaYear = dateTha.ToString("dd MMM yyyy", thaDate)
-        Label7.Text = thisThaYear
+        Label7.Text = DateTimePicker1.Value.ToString("dd MMM yyyy", thaDate)
         ShowAll1()
         incometoday()
         outcar()
@@ -357,7 +346,7 @@ Public Class ReportView1
         If dtSt.Tables("modelist").Rows.Count <> 0 Then
             ' SUM over no matching rows returns NULL rather than 0, which shows here as the
             ' no-data text.
-            If IsDBNull((dtSt.Tables("modelist").Rows(0)("summoney"))) Then
+            If IsDBNull(dtSt.Tables("modelist").Rows(0)("summoney")) Then
                 Label2.Text = "  ไม่มีข้อมูล  "
             Else
                 Label2.Text = CStr(dtSt.Tables("modelist").Rows(0)("summoney")) + " บาท"
@@ -398,7 +387,7 @@ Public Class ReportView1
 
         ' If there are rows in the table
         If dtSt.Tables("modelist").Rows.Count <> 0 Then
-            If IsDBNull((dtSt.Tables("modelist").Rows(0)("summoney"))) Then
+            If IsDBNull(dtSt.Tables("modelist").Rows(0)("summoney")) Then
                 Label9.Text = "  ไม่มีข้อมูล  "
             Else
                 Label9.Text = CStr(dtSt.Tables("modelist").Rows(0)("summoney")) + " คัน"
@@ -440,7 +429,7 @@ Public Class ReportView1
 
         ' If there are rows in the table
         If dtSt.Tables("modelist").Rows.Count <> 0 Then
-            If IsDBNull((dtSt.Tables("modelist").Rows(0)("summoney"))) Then
+            If IsDBNull(dtSt.Tables("modelist").Rows(0)("summoney")) Then
                 Label8.Text = "  ไม่มีข้อมูล  "
             Else
                 Label8.Text = CStr(dtSt.Tables("modelist").Rows(0)("summoney")) + " คัน"
