@@ -21,14 +21,14 @@ Public Class ReportView1
     Dim dateEng As Date
     Dim IDGenCode As String
 
-    Private Sub Report1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub ReportView1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         ' No date is picked yet, so the income shown is that of the picker's first date, today.
-        Dim englishDate As Globalization.CultureInfo = New System.Globalization.CultureInfo("en-US")
+        Dim englishCulture As Globalization.CultureInfo = New System.Globalization.CultureInfo("en-US")
         dateEng = DateTimePicker1.Value
-        dayselect = dateEng.ToString("dd", englishDate)
-        monthselect = dateEng.ToString("MM", englishDate)
-        yearselect = dateEng.ToString("yyyy", englishDate)
+        dayselect = dateEng.ToString("dd", englishCulture)
+        monthselect = dateEng.ToString("MM", englishCulture)
+        yearselect = dateEng.ToString("yyyy", englishCulture)
         incometoday()
 
     End Sub
@@ -91,7 +91,7 @@ Public Class ReportView1
         End If
 
     End Sub
-    Public Sub ShowAll1()
+    Public Sub ShowPickedDay()
 
         ' Define the connection to our database
 
@@ -155,7 +155,7 @@ Public Class ReportView1
 
     End Sub
 
-    Public Sub ShowAll2()
+    Public Sub ShowStillParked()
 
         ' Define the connection to our database
 
@@ -208,22 +208,22 @@ Public Class ReportView1
 
     End Sub
     Private Sub Button1_Click_1(sender As Object, e As EventArgs) Handles Button1.Click
-        Dim englishDate As Globalization.CultureInfo = New System.Globalization.CultureInfo("en-US")
+        Dim englishCulture As Globalization.CultureInfo = New System.Globalization.CultureInfo("en-US")
         ' The date parts are taken under en-US so the year is Gregorian. Under th-TH, yyyy gives
         ' the Buddhist-era year, e.g. 2567 for 2024.
         dateEng = DateTimePicker1.Value
         ' These are two-digit text with a leading zero, e.g. 5 March 2024 gives "05", "03" and
         ' "2024". These strings are what the queries compare against DAY, MONTH and YEAR.
-        dayselect = dateEng.ToString("dd", englishDate)
-        monthselect = dateEng.ToString("MM", englishDate)
-        yearselect = dateEng.ToString("yyyy", englishDate)
+        dayselect = dateEng.ToString("dd", englishCulture)
+        monthselect = dateEng.ToString("MM", englishCulture)
+        yearselect = dateEng.ToString("yyyy", englishCulture)
 
-        Dim thaDate As Globalization.CultureInfo = New System.Globalization.CultureInfo("th-TH")
+        Dim thaiCulture As Globalization.CultureInfo = New System.Globalization.CultureInfo("th-TH")
 
         ' The label shows the same date under th-TH, so its year is 543 above the Gregorian year
         ' used in the queries.
-        Label7.Text = DateTimePicker1.Value.ToString("dd MMM yyyy", thaDate)
-        ShowAll1()
+        Label7.Text = DateTimePicker1.Value.ToString("dd MMM yyyy", thaiCulture)
+        ShowPickedDay()
         incometoday()
         outcar()
         incar()
@@ -291,7 +291,7 @@ Public Class ReportView1
 
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
 
-        ShowAll2()
+        ShowStillParked()
 
     End Sub
     ''' <summary>
@@ -299,16 +299,16 @@ Public Class ReportView1
     ''' </summary>
     Private Sub DateTimePicker1_ValueChanged(sender As Object, e As EventArgs) Handles DateTimePicker1.ValueChanged
 
-        Dim englishDate As Globalization.CultureInfo = New System.Globalization.CultureInfo("en-US")
+        Dim englishCulture As Globalization.CultureInfo = New System.Globalization.CultureInfo("en-US")
         dateEng = DateTimePicker1.Value
-        dayselect = dateEng.ToString("dd", englishDate)
-        monthselect = dateEng.ToString("MM", englishDate)
-        yearselect = dateEng.ToString("yyyy", englishDate)
+        dayselect = dateEng.ToString("dd", englishCulture)
+        monthselect = dateEng.ToString("MM", englishCulture)
+        yearselect = dateEng.ToString("yyyy", englishCulture)
 
-        Dim thaDate As Globalization.CultureInfo = New System.Globalization.CultureInfo("th-TH")
+        Dim thaiCulture As Globalization.CultureInfo = New System.Globalization.CultureInfo("th-TH")
 
-        Label7.Text = DateTimePicker1.Value.ToString("dd MMM yyyy", thaDate)
-        ShowAll1()
+        Label7.Text = DateTimePicker1.Value.ToString("dd MMM yyyy", thaiCulture)
+        ShowPickedDay()
         incometoday()
         outcar()
         incar()
